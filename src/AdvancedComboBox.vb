@@ -108,16 +108,19 @@ Public Class AdvancedComboBox
     ''' <summary>
     ''' Rejects disabled picks from any source, mouse or code, by putting the index back to
     ''' mPreviousIndex. That assignment re-enters this method with an enabled item or -1. With item
-    ''' 0 enabled and item 1 disabled, choosing 1 after 0 returns the selection to 0.
+    ''' 0 enabled and item 1 disabled, choosing 1 after 0 returns the selection to 0. Only accepted
+    ''' picks and -1 are handed on to the SelectedIndexChanged event.
     ''' </summary>
     Protected Overrides Sub OnSelectedIndexChanged(ByVal e As System.EventArgs)
         If Not SelectedIndex = -1 Then
             If Not Items.Item(MyBase.SelectedIndex).Enabled Then
                 MyBase.SelectedIndex = mPreviousIndex
+                Exit Sub
             Else
                 mPreviousIndex = MyBase.SelectedIndex
             End If
         End If
+        MyBase.OnSelectedIndexChanged(e)
     End Sub
 
     Private Sub mItems_Cleared() Handles mItems.Cleared

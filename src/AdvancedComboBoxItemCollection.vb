@@ -15,7 +15,8 @@ Public Class AdvancedComboBoxItemCollection
     Public Event Cleared()
 #End Region
     ''' <summary>
-    ''' Owning control, refreshed after each change. It is set only by the first constructor.
+    ''' Owning control, refreshed after each change. It is set only by the first constructor; a
+    ''' collection copied from an ICollection has none and skips the refresh.
     ''' </summary>
     Private mControl As AdvancedComboBox
     Public Sub New(ByVal oControl As AdvancedComboBox)
@@ -83,22 +84,22 @@ Public Class AdvancedComboBoxItemCollection
     ''' </summary>
     Protected Overrides Sub OnClearComplete()
         RaiseEvent Cleared()
-        mControl.Refresh()
+        If Not mControl Is Nothing Then mControl.Refresh()
     End Sub
 
     Protected Overrides Sub OnInsertComplete(ByVal index As Integer, ByVal value As Object)
         RaiseEvent ItemInserted(index, DirectCast(value, AdvancedComboBoxItem))
-        mControl.Refresh()
+        If Not mControl Is Nothing Then mControl.Refresh()
     End Sub
 
     Protected Overrides Sub OnRemoveComplete(ByVal index As Integer, ByVal value As Object)
         RaiseEvent ItemRemoved(index, DirectCast(value, AdvancedComboBoxItem))
-        mControl.Refresh()
+        If Not mControl Is Nothing Then mControl.Refresh()
     End Sub
 
     Protected Overrides Sub OnSetComplete(ByVal index As Integer, ByVal oldValue As Object, ByVal newValue As Object)
         RaiseEvent ItemChanged(index, DirectCast(oldValue, AdvancedComboBoxItem), DirectCast(newValue, AdvancedComboBoxItem))
-        mControl.Refresh()
+        If Not mControl Is Nothing Then mControl.Refresh()
     End Sub
 
 End Class
