@@ -10,7 +10,8 @@ Public Class AdvancedComboBox
     Private WithEvents mItems As AdvancedComboBoxItemCollection
     ''' <summary>
     ''' Last index whose item was enabled when selected. OnSelectedIndexChanged falls back to it
-    ''' when a disabled item gets picked, and -1 means there is no selection to return to.
+    ''' when a disabled item gets picked, and -1 means there is no selection to return to, as after
+    ''' the selection or the list is cleared.
     ''' </summary>
     Private mPreviousIndex As Integer = -1
 
@@ -119,12 +120,15 @@ Public Class AdvancedComboBox
             Else
                 mPreviousIndex = MyBase.SelectedIndex
             End If
+        Else
+            mPreviousIndex = -1
         End If
         MyBase.OnSelectedIndexChanged(e)
     End Sub
 
     Private Sub mItems_Cleared() Handles mItems.Cleared
         MyBase.Items.Clear()
+        mPreviousIndex = -1
     End Sub
 
     ''' <summary>

@@ -112,6 +112,15 @@ Public Class AdvancedComboBoxTests
         c.SelectedIndex = 0
         c.SelectedIndex = 1
         Assert.Equal(0, c.SelectedIndex)
+        c.SelectedIndex = -1
+        c.SelectedIndex = 1
+        Assert.Equal(-1, c.SelectedIndex)
+        c.SelectedIndex = 0
+        c.Items.Clear()
+        c.Items.Add("a")
+        c.Items.Add(New AdvancedComboBoxItem("b") With {.Enabled = False})
+        c.SelectedIndex = 1
+        Assert.Equal(-1, c.SelectedIndex)
     End Sub
 
     <Fact>
