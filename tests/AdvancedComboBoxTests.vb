@@ -1,5 +1,3 @@
-Imports System.Collections
-
 ''' <summary>
 ''' Reaches the control's own protected key and paint handling the way the base ComboBox calls it.
 ''' </summary>
